@@ -8,6 +8,22 @@ Namespace DrabeBex
 Public Class ApplicationConfig
     Inherits Config
 
+    ''' <summary>
+    ''' System codes of [System Settings] whose setting layout the program names. Any other code
+    ''' uses the 5XG layout.
+    ''' </summary>
+    Public Enum System As Integer
+        KE4 = 5
+    End Enum
+
+    ''' <summary>
+    ''' ProcessingFlag bits beside 1 (no log), 2 (no switch settings), 4 (serial code) and &amp;H80
+    ''' (password accepted).
+    ''' </summary>
+    Public Enum Processing As Byte
+        Inspec = &H8
+    End Enum
+
 #Region "Properties"
     Private _PortNumber As String
 

@@ -256,6 +256,8 @@ Public Class CollectControl
         SynchronizingObject = SyncObj
 
         NodeCount = 0
+        _ExecNodesCU.Clear()
+        _ExecNodesCH.Clear()
         _ExecIndex = 0
         _ExecIndexCU = 0
         If ExecProcess = Process.LogAll Then

@@ -22,7 +22,7 @@ Public Class Config
     ''' Fills returnedString with NUL-separated "key=value" entries ending in a double NUL. The
     ''' return value is the number of characters copied.
     ''' </summary>
-    <DllImport("KERNEL32.DLL", CharSet:=CharSet.Auto)>
+    <DllImport("KERNEL32.DLL", CharSet:=CharSet.Unicode)>
     Public Shared Function GetPrivateProfileSection(ByVal appName As String, ByVal returnedString As String, ByVal bufferSize As Integer, ByVal fileName As String) As Integer
     End Function
 

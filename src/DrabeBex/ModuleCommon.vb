@@ -18,6 +18,13 @@ Public Module ModuleCommon
         OK
         NG
     End Enum
+    ''' <summary>
+    ''' The reply code that starts a log record: CU for an ACT unit, CH for an RC channel.
+    ''' </summary>
+    Public Enum DataType As Byte
+        CU = &HF1
+        CH = &HF2
+    End Enum
 
     ''' <summary>
     ''' Creates each missing level of a backslash path in turn, e.g. "C:\a\b" checks "C:\", "C:\a\",

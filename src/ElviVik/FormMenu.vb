@@ -1,5 +1,5 @@
-Imports DALTEVANSystemTool
-Imports DALTEVANSystemTool.ModuleCommon
+Imports DrabeBex
+Imports DrabeBex.ModuleCommon
 
 Namespace ElviVik
 Public Class FormMenu
