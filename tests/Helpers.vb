@@ -66,12 +66,15 @@ Module Helpers
     End Sub
 
     ''' <summary>
-    ''' Answers the next modal form of type T that opens, from inside the modal loop that shows it.
+    ''' Answers the next modal form of type T that opens in the next ten seconds, from inside the
+    ''' modal loop that shows it.
     ''' </summary>
     Public Sub Answer(Of T As Form)(Action As Action(Of T))
         Dim timer As New Windows.Forms.Timer With {.Interval = 50}
+        Dim limit As DateTime = Now.AddSeconds(10)
         AddHandler timer.Tick, Sub()
                                    Dim open As T = Application.OpenForms.OfType(Of T)().LastOrDefault(Function(f) f.Visible AndAlso f.Modal)
+                                   If Now > limit Then timer.Stop()
                                    If open Is Nothing Then Exit Sub
                                    timer.Stop()
                                    Action(open)
