@@ -43,9 +43,9 @@ Module Helpers
     ''' Writes NAME.unit with the system code, running and stored setting bytes, and log records
     ''' (node, record bytes).
     ''' </summary>
-    Public Sub WriteUnit(Name As String, System As Byte, Running As String, Stored As String, ParamArray Logs As Tuple(Of Byte, Byte())())
+    Public Sub WriteUnit(Name As String, System As Byte, Running As String, Stored As String, ParamArray Logs As Tuple(Of Integer, Byte())())
         Dim lines As New List(Of String) From {"System=" & System.ToString("X2"), "Running=" & Running, "Stored=" & Stored}
-        lines.AddRange(Logs.Select(Function(l) "Log=" & String.Join(" ", {l.Item1}.Concat(l.Item2).Select(Function(b) b.ToString("X2")))))
+        lines.AddRange(Logs.Select(Function(l) "Log=" & String.Join(" ", {CByte(l.Item1)}.Concat(l.Item2).Select(Function(b) b.ToString("X2")))))
         File.WriteAllLines(Path.Combine(Folder, Name & ".unit"), lines)
     End Sub
 

@@ -283,9 +283,9 @@ Public Class FailRecord
         Me.PreOneFlag = False
         ' A snapshot whose bytes are all &HFF leaves its flag False; any other byte sets it.
         Dim INI As Byte = &HFF
-        ' The loop reads DataSize + 1 bytes per snapshot. For CU the last byte read is 171 + 63 =
-        ' 234, the final byte of a 235-byte row.
-        For i As Integer = 0 To Me.DataSize
+        ' The loop reads the DataSize bytes of each snapshot. For CU the last byte read is 171 + 62
+        ' = 233, the byte before the checksum of a 235-byte row.
+        For i As Integer = 0 To Me.DataSize - 1
             If Me.CurrentData(i) <> INI Then Me.CurrentFlag = True
             If Me.PrevHarfData(i) <> INI Then Me.PreHarfFlag = True
             If Me.PrevOneData(i) <> INI Then Me.PreOneFlag = True

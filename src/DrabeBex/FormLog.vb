@@ -102,8 +102,8 @@ Public Class FormLog
     End Function
 
     Private Sub ShowRecords(Results As List(Of FailRecord))
-        Records = Results
         ViewLog.Rows.Clear()
+        Records = Results
         For Idx As Integer = 0 To Records.Count - 1
             ViewLog.Rows.Add(RowValues(Idx, False))
         Next
