@@ -68,7 +68,7 @@ Partial Class FormSetting
         Me.ViewSetting.RowHeadersVisible = False
         Me.ViewSetting.RowHeadersWidthSizeMode = System.Windows.Forms.DataGridViewRowHeadersWidthSizeMode.DisableResizing
         Me.ViewSetting.RowTemplate.DefaultCellStyle.Padding = New System.Windows.Forms.Padding(5)
-        Me.ViewSetting.RowTemplate.Height = 26
+        Me.ViewSetting.RowTemplate.Height = 30
         Me.ViewSetting.RowTemplate.Resizable = System.Windows.Forms.DataGridViewTriState.[False]
         '
         'ColumnConfig
