@@ -42,8 +42,16 @@ Public Class ConfigSetting
         Return From p In Me.GetType().GetProperties() Where p.Name.StartsWith(prefix) Select p.Name
     End Function
 
-    Private Function FolderPath() As String
-        Return My.Application.Info.DirectoryPath & If(Microsoft.VisualBasic.Right(My.Application.Info.DirectoryPath, 1) = "\", "", "\") & "ConfigSettings"
+    ''' <summary>
+    ''' The ini file the user chooses in the ConfigSettings folder, or Nothing when cancelled.
+    ''' </summary>
+    Private Function ChooseFile(Dialog As FileDialog) As String
+        Using Dialog
+            Dialog.InitialDirectory = My.Application.Info.DirectoryPath & If(Microsoft.VisualBasic.Right(My.Application.Info.DirectoryPath, 1) = "\", "", "\") & "ConfigSettings"
+            Dialog.Filter = "ini (*.ini)|*.ini"
+            Dialog.DefaultExt = "ini"
+            Return If(Dialog.ShowDialog() = DialogResult.OK, Dialog.FileName, Nothing)
+        End Using
     End Function
 
     ''' <summary>
@@ -51,13 +59,8 @@ Public Class ConfigSetting
     ''' layout. Nothing changes unless every value was read.
     ''' </summary>
     Public Overrides Function LoadConfigSettings() As Integer
-        Dim file As String
-        Using Dialog As New OpenFileDialog
-            Dialog.InitialDirectory = FolderPath()
-            Dialog.Filter = "ini (*.ini)|*.ini"
-            If Dialog.ShowDialog() <> DialogResult.OK Then Return 1
-            file = Dialog.FileName
-        End Using
+        Dim file As String = ChooseFile(New OpenFileDialog)
+        If file Is Nothing Then Return 1
 
         Dim values As New Dictionary(Of String, Integer)
         For Each name As String In ValueNames()
@@ -74,14 +77,8 @@ Public Class ConfigSetting
     ''' Returns 0 when saved, 1 when the user cancels and 2 when the file cannot be written.
     ''' </summary>
     Public Overrides Function SaveConfigSettings() As Integer
-        Dim file As String
-        Using Dialog As New SaveFileDialog
-            Dialog.InitialDirectory = FolderPath()
-            Dialog.Filter = "ini (*.ini)|*.ini"
-            Dialog.DefaultExt = "ini"
-            If Dialog.ShowDialog() <> DialogResult.OK Then Return 1
-            file = Dialog.FileName
-        End Using
+        Dim file As String = ChooseFile(New SaveFileDialog)
+        If file Is Nothing Then Return 1
 
         For Each name As String In ValueNames()
             If Config.WritePrivateProfileString(SECTION, name, CallByName(Me, name, CallType.Get).ToString(), file) = 0 Then Return 2

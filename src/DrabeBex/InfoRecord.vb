@@ -15,9 +15,6 @@ Public Class InfoRecord
 
     Private Const SERIAL_SIZE As Integer = 16
 
-    Private _SystemCode As Integer
-    Private _IsNew As Boolean = True
-
     ''' <summary>
     ''' The bytes the unit runs with now, keys 0 to 3.
     ''' </summary>
@@ -31,20 +28,15 @@ Public Class InfoRecord
     Public Property SerialCode As String
     Public Property SettingResults As ModuleCommon.CheckResult
 
+    ''' <summary>
+    ''' -1 until the unit's system code has been taken.
+    ''' </summary>
+    Public Property SystemCode As Integer = -1 Implements ICommand.SystemCode
+
     Public ReadOnly Property IsNew As Boolean Implements ICommand.IsNew
         Get
-            Return _IsNew
+            Return SystemCode < 0
         End Get
-    End Property
-
-    Public Property SystemCode As Integer Implements ICommand.SystemCode
-        Get
-            Return _SystemCode
-        End Get
-        Set(value As Integer)
-            _SystemCode = value
-            _IsNew = False
-        End Set
     End Property
 
     ''' <summary>

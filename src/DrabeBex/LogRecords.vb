@@ -6,23 +6,15 @@ Public Class LogRecords
     Inherits List(Of FailRecord)
     Implements ICommand
 
-    Private _SystemCode As Integer
-    Private _IsNew As Boolean = True
+    ''' <summary>
+    ''' -1 until the unit's system code has been taken.
+    ''' </summary>
+    Public Property SystemCode As Integer = -1 Implements ICommand.SystemCode
 
     Public ReadOnly Property IsNew As Boolean Implements ICommand.IsNew
         Get
-            Return _IsNew
+            Return SystemCode < 0
         End Get
-    End Property
-
-    Public Property SystemCode As Integer Implements ICommand.SystemCode
-        Get
-            Return _SystemCode
-        End Get
-        Set(value As Integer)
-            _SystemCode = value
-            _IsNew = False
-        End Set
     End Property
 
     ''' <summary>
