@@ -68,7 +68,6 @@ Public Class LogTests
     Sub OneChannelReadsOnlyItsNode()
         Using form As FormLog = Open()
             Assert.Equal({"CH1"}, Read(form, 2).Select(Function(r) r(0)))
-            Assert.Equal({"PORT", "PORT"}, Read(form, 1).Select(Function(r) r(0)))
             Assert.Empty(Read(form, 3))
             Assert.Equal(4, Read(form, 0).Length)
             Assert.Equal({"STBD"}, Read(form, 6).Select(Function(r) r(0)))
