@@ -15,7 +15,7 @@ Module Helpers
     ''' </summary>
     Public Sub Setup(Port As String, ParamArray Extra As String())
         File.WriteAllLines(Path.Combine(Folder, "DrabeBex.ini"), {
-            "[Application Settings]", "Output=" & Path.Combine(Folder, "out"), "Password=secret"}.Concat(Extra).Concat({
+            "[Application Settings]", "Output=./Output", "Password=secret"}.Concat(Extra).Concat({
             "[System Settings]", "5=KE4,KE4 unit", "6=5XG,5XG unit",
             "[Node Settings]", "0=ACT,PORT,0", "1=RC,CH1,1", "2=RC,CH2,2", "3=RC,CH3,3", "4=RC,CH4,4", "5=ACT,STBD,5", "6=ACT,CP,6", "7=ACT,CS,7",
             "[Communication Settings]", "Port=" & Port,

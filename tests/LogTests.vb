@@ -55,12 +55,13 @@ Public Class LogTests
             Assert.Equal({"Error code", "1A Overheat", "1A Overheat", "-"}, detail.Rows(0).ItemArray)
             Assert.Equal({"", "23 Low voltage", "-", "-"}, detail.Rows(1).ItemArray)
 
-            Dim output As String = Path.Combine(Folder, "out")
+            Dim output As String = Path.GetFullPath("Output")
             If Directory.Exists(output) Then Directory.Delete(output, True)
             form.ButtonSave.PerformClick()
             Dim lines As String() = File.ReadAllLines(Directory.GetFiles(output).Single())
             Assert.Equal("PORT,       2:05,       1:00,1A", lines(0))
             Assert.Equal(4, lines.Length)
+            Assert.DoesNotContain(Directory.GetDirectories("."), Function(d) d.EndsWith("\"))
         End Using
     End Sub
 
@@ -91,6 +92,7 @@ Public Class LogTests
     Sub ClearEmptiesTheUnitAfterAsking()
         Using form As FormLog = Open()
             Read(form, 0)
+            form.ViewLog.CurrentCell = form.ViewLog.Rows(1).Cells(0)
             Answer(Of DialogMessage)(Sub(d) d.No_Button.PerformClick())
             form.ButtonClear.PerformClick()
             Assert.Equal(4, File.ReadAllLines(Path.Combine(Folder, "L1.unit")).Count(Function(l) l.StartsWith("Log=")))
@@ -99,6 +101,7 @@ Public Class LogTests
             form.ButtonClear.PerformClick()
             Pump(Function() form.ButtonRead.Enabled)
             Assert.Equal(0, form.ViewLog.Rows.Count)
+            Assert.Null(form.ViewDetail.DataSource)
             Assert.DoesNotContain(File.ReadAllLines(Path.Combine(Folder, "L1.unit")), Function(l) l.StartsWith("Log="))
             Assert.Empty(Read(form, 0))
         End Using

@@ -103,6 +103,7 @@ Public Class FormLog
 
     Private Sub ShowRecords(Results As List(Of FailRecord))
         ViewLog.Rows.Clear()
+        ViewDetail.DataSource = Nothing
         Records = Results
         For Idx As Integer = 0 To Records.Count - 1
             ViewLog.Rows.Add(RowValues(Idx, False))
