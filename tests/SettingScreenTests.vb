@@ -106,6 +106,10 @@ Public Class SettingScreenTests
 
         WriteUnit("T5", 5, "02 02 55 0A", "00 00 00 00")
         Using form As FormSetting = Open()
+            ' After an earlier job whose second has passed, the write's dialog still waits its own.
+            Answer(Of DialogMessage)(Sub(d) d.Yes_Button.PerformClick())
+            form.ButtonInit.PerformClick()
+            Finish(form)
             Dim message As String = Nothing
             AnswerFile(empty)
             Answer(Of DialogMessage)(Sub(d)
@@ -122,7 +126,10 @@ Public Class SettingScreenTests
             Assert.Equal("100 %", form.ViewSetting.Rows(7).Cells(2).Value)
             Assert.True(form.ButtonWrite.Enabled)
             Answer(Of DialogMessage)(Sub(d) d.Yes_Button.PerformClick())
+            Dim watch As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
             form.ButtonWrite.PerformClick()
+            Pump(Function() Application.OpenForms.OfType(Of DialogExec)().Single().ButtonClose.Enabled)
+            Assert.InRange(watch.ElapsedMilliseconds, 900, 10000)
             Finish(form)
         End Using
         Assert.Equal("02 02 55 0A", UnitLine("T5", "Stored"))
@@ -181,6 +188,10 @@ Public Class SettingScreenTests
         Assert.Equal({"IVS", "Valid"}, {table.Rows(0)("item"), table.Rows(0)("value")})
         Assert.Equal({"Forward current output", "24", "Lo:5.0mA / Hi:20.5mA"}, table.Rows(11).ItemArray)
         Assert.Equal("-", table.Rows(9)("value"))
+
+        ModuleCommon.SysCode = 5
+        config(3) = 25
+        Assert.Equal("76.0 mm", LogTools.AnalizeConfig(config).Rows(10)("value"))
     End Sub
 
     <Fact>
@@ -205,6 +216,17 @@ Public Class SettingScreenTests
         Assert.True(control.ExecStart(Nothing))
         Pump(Function() failed.HasValue)
         Assert.Equal(CollectControl.ErrorCodes.Differ, failed)
+
+        ' A write that fails, as on a lost port (here the unit cannot store the change), ends the
+        ' run with Failed.
+        failed = Nothing
+        control.ExecProcess = CollectControl.Process.Initialize
+        control.Records = New InfoRecord()
+        Using File.Open(Path.Combine(Folder, "T5.unit"), FileMode.Open, FileAccess.Read, FileShare.Read)
+            Assert.True(control.ExecStart(Nothing))
+            Pump(Function() failed.HasValue)
+        End Using
+        Assert.Equal(CollectControl.ErrorCodes.Failure, failed)
 
         Setup("NONE")
         Assert.False(control.ExecStart(Nothing))

@@ -59,6 +59,12 @@ Public Class SettingsTests
         Assert.Equal("newest", File.ReadAllText(Path.Combine(logs, "operation.log.1")))
         Assert.Equal("older", File.ReadAllText(Path.Combine(logs, "operation.log.2")))
 
+        ' Ten or more: operation.log.10 is moved before operation.log.9 takes its name.
+        For i As Integer = 1 To 10 : File.WriteAllText(Path.Combine(logs, "operation.log." & i), i.ToString()) : Next
+        AppInfo.LogCount = 11
+        ModuleCommon.LogInitialize()
+        Assert.Equal({"10", "9"}, {File.ReadAllText(Path.Combine(logs, "operation.log.11")), File.ReadAllText(Path.Combine(logs, "operation.log.10"))})
+
         AppInfo.LogCount = 0
         ModuleCommon.LogInitialize()
         Assert.Empty(Directory.GetFiles(logs))

@@ -248,6 +248,8 @@ Public Class CollectControl
     Public Function ExecStart(SyncObj As Object) As Boolean
         Dim ch As String = ""
 
+        If Not IsNothing(KillExec) Then KillExec.Dispose()
+        If Not IsNothing(RecvExec) Then RecvExec.Dispose()
         KillExec = New AutoResetEvent(False)
         RecvExec = New AutoResetEvent(False)
 
@@ -328,7 +330,7 @@ Public Class CollectControl
     ''' <summary>
     ''' Join blocks until the worker ends. Events are posted with BeginInvoke, so calling this from
     ''' the UI thread does not wait on their handlers. The worker's Finally also calls Close, which
-    ''' acts only on an open port.
+    ''' acts only on a port not yet released.
     ''' </summary>
     Public Sub ExecStop()
         KillExec.Set()
@@ -373,7 +375,7 @@ Public Class CollectControl
     End Function
 
     Private Sub Close()
-        If Not IsNothing(Comm) AndAlso Comm.IsOpen Then
+        If Not IsNothing(Comm) Then
 
             Comm.Close()
             Comm.Dispose()
@@ -603,8 +605,8 @@ Public Class CollectControl
                             If RecvBuff(CMND_OFFSET) = RES_KEP Then
                                 ' A keep-alive with step 0 sets the scale, splitting this node's
                                 ' share of 100 into data(1) steps. With 2 nodes and 10 steps, each
-                                ' step is worth 5.
-                                If RecvBuff(DATA_OFFSET) = 0 Then SeqRate = ProgressTotal / (NodeCount) / RecvBuff(DATA_OFFSET + 1)
+                                ' step is worth 5. Returned has no node list and counts as one node.
+                                If RecvBuff(DATA_OFFSET) = 0 Then SeqRate = ProgressTotal / Math.Max(NodeCount, 1) / RecvBuff(DATA_OFFSET + 1)
 
                                 OnProgress(New ProgressEventArgs(ProgressNo + RecvBuff(DATA_OFFSET) * SeqRate, ProgressTotal))
                                 ' Waiting goes on for the data frames after a keep-alive.
@@ -659,10 +661,11 @@ Public Class CollectControl
                                         ' ACT units are taken before RC channels, the same order
                                         ' SendCommand uses.
                                         If ExecCH < 0 Then
+                                            ' The node just finished is counted, so the sum of the
+                                            ' index counters is the number of finished nodes.
+                                            If _ExecNodesCU.Count > _ExecIndexCU Then _ExecIndexCU += 1 Else _ExecIndex += 1
                                             If _ExecNodesCU.Count > _ExecIndexCU Then
-                                                ' The index counters were advanced when each request
-                                                ' was sent, so their sum is the number of finished
-                                                ' nodes. With 4 nodes and 1 done this gives 25.
+                                                ' With 4 nodes and 1 done this gives 25.
                                                 ProgressNo = CInt(ProgressTotal / (NodeCount) * (_ExecIndex + _ExecIndexCU))
                                                 OnProgress(New ProgressEventArgs(ProgressNo, ProgressTotal))
                                                 ' Each node starts again with the REQ_SYS exchange
@@ -833,19 +836,16 @@ Public Class CollectControl
                         RequestCode = REQ_LOG : dt_buff(LEN_OFFSET) = REQ_LOG_LEN : dt_buff(LEN_OFFSET + 1) = 0
                         ' On cancel, the same request is sent with COL_STP in place of COL_GET.
                         dt_buff(DATA_OFFSET) = If(Code = Cause.Cancel, CollectControl.COL_STP, CollectControl.COL_GET)
+                        ' The index advances in Sequence when the node's end frame arrives, so a
+                        ' resend or a stop addresses the node in progress.
                         dt_buff(DATA_OFFSET + 1) = _ExecNodesCU.Item(_ExecIndexCU)
                         index = DATA_OFFSET + 1
-                        ' The index advances when the request is sent, and Sequence relies on this
-                        ' to count finished nodes.
-                        _ExecIndexCU += 1
                     Else
                         RequestCode = REQ_RET : dt_buff(LEN_OFFSET) = REQ_RET_LEN : dt_buff(LEN_OFFSET + 1) = 0
                         dt_buff(DATA_OFFSET) = If(Code = Cause.Cancel, CollectControl.COL_STP, CollectControl.COL_GET)
                         dt_buff(DATA_OFFSET + 1) = _ExecNodesCH.Item(_ExecIndex)
                         dt_buff(DATA_OFFSET + 2) = &H0
                         index = DATA_OFFSET + 2
-
-                        _ExecIndex += 1
                     End If
 
                 Case Process.Log            'REQ_LOG / REQ_RET
@@ -908,11 +908,12 @@ Public Class CollectControl
         LogEntry(Level.DBG, RequestCode.ToString("X2"), "CollectControl.SendCommand")
         Try
             Comm.Write(dt_buff, 0, len)
-            ' 3000 is the reply timeout in milliseconds. A failed write leaves 0, which ends the
-            ' run with the error only logged.
+            ' 3000 is the reply timeout in milliseconds. A failed write raises Failed and leaves 0,
+            ' which ends the run.
             result = 3000
         Catch ex As Exception
             LogEntry(Level.ERR, ex.Message, "CollectControl.SendCommand")
+            OnFailed(New FailedEventArgs(ErrorCodes.Failure))
         End Try
 
         Return result

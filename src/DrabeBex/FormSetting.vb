@@ -729,6 +729,8 @@ Public Class FormSetting
             End If
         End Using
 
+        Me.RetryFlag = False
+        Me.WaitFlag = False
         'Write=integerの書込み
         Results.SettingFlag = True
         Results.ExecProcess = CollectControl.Process.Setting

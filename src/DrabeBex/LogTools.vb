@@ -313,7 +313,7 @@ Public Class LogTools
                 lst.Add(New KeyValuePair(Of Integer, String)(28, String.Format(My.Resources.LogMessages.CV_mm, "71.5")))
                 lst.Add(New KeyValuePair(Of Integer, String)(27, String.Format(My.Resources.LogMessages.CV_mm, "73.0")))
                 lst.Add(New KeyValuePair(Of Integer, String)(26, String.Format(My.Resources.LogMessages.CV_mm, "74.5")))
-                lst.Add(New KeyValuePair(Of Integer, String)(25, String.Format(My.Resources.LogMessages.CV_mm, "78.5")))
+                lst.Add(New KeyValuePair(Of Integer, String)(25, String.Format(My.Resources.LogMessages.CV_mm, "76.0")))
             Case Else
         End Select
 

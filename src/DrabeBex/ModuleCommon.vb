@@ -76,8 +76,9 @@ Public Module ModuleCommon
         End If
         ' 最後は数字の大きいものに1を加算。ファイリングカウントより大きいものは削除
         SearchFile = System.IO.Directory.GetFiles(LogFolder, "operation.*")
-        Array.Sort(Of String)(SearchFile)
-        ' Descending order renames larger suffixes before smaller ones are moved onto them.
+        ' Shorter names first, so operation.log.10 sorts after operation.log.9. Descending order
+        ' renames larger suffixes before smaller ones are moved onto them.
+        SearchFile = SearchFile.OrderBy(Function(f) f.Length).ThenBy(Function(f) f).ToArray()
         Array.Reverse(SearchFile)
         For Each FilePath In SearchFile
             If AppInfo.LogCount = 0 Then
