@@ -475,7 +475,6 @@ Public Class CollectControl
     ''' </summary>
     Public Function ParseCommand(FirstFlag As Boolean) As Integer
         Dim ch As Byte
-        Dim BuffString As String = ""
 
         Try
             If FirstFlag Then
@@ -484,9 +483,6 @@ Public Class CollectControl
                 If TempLength = 0 Then Return 0
                 Comm.Read(TempBuff, 0, TempLength)
                 TempIndex = 0
-                For temp As Integer = 0 To TempLength - 1
-                    BuffString &= TempBuff(temp).ToString("X2")
-                Next
             End If
 
             ' Resumes at TempIndex, so bytes after a completed frame are parsed on the next call
@@ -499,7 +495,7 @@ Public Class CollectControl
                     ' with a high nibble of F that is not a known response code ends the run with
                     ' Invalid.
                     If (ch And &HF0) = &HF0 Then
-                        If ch >= &HF0 And ch <= &HF5 Or ch = &HF9 Or ch = &HFA Or ch = &HFE Then
+                        If ch >= RES_SYS And ch <= RES_INI Or ch = RES_CLR Or ch = RES_SER Or ch = RES_KEP Then
                             StartFlag = True
                             RecvBuff(CMND_OFFSET) = ch
                             RecvLength = 1
@@ -550,7 +546,7 @@ Public Class CollectControl
 
                 Return SendCommand()
             Case Cause.Response
-                LogEntry(Level.DBG, String.Format("{0:X2}:{1:X2}", RecvBuff(0), RecvBuff(3)), "CollectControl.Sequence")
+                LogEntry(Level.DBG, String.Format("{0:X2}:{1:X2}", RecvBuff(CMND_OFFSET), RecvBuff(DATA_OFFSET)), "CollectControl.Sequence")
 
                 Select Case RequestCode
                     Case REQ_SYS
@@ -570,24 +566,24 @@ Public Class CollectControl
                             Next
                             ' Element 0 is the low byte on a little-endian machine, the same as
                             ' sum And &HFF.
-                            tmp = BitConverter.GetBytes(CInt(sum)).ElementAt(0)
+                            tmp = BitConverter.GetBytes(sum).ElementAt(0)
                             If Not tmp = RecvBuff(DATA_OFFSET + CommandLength) Then
                                 OnFailed(New FailedEventArgs(ErrorCodes.Checksum))
                                 Return 0
                             End If
 
-                            ' RecvBuff(3) is the unit's system code and must be a known system. A
-                            ' new record takes the code on; an existing record must carry the same
-                            ' code, or the reply counts as Differ.
-                            If AppInfo.Systems.ContainsKey(RecvBuff(3)) Then
+                            ' The first data byte is the unit's system code and must be a known
+                            ' system. A new record takes the code on; an existing record must carry
+                            ' the same code, or the reply counts as Differ.
+                            If AppInfo.Systems.ContainsKey(RecvBuff(DATA_OFFSET)) Then
                                 If Not Records.IsNew Then
-                                    If Not Records.SystemCode = RecvBuff(3) Then
+                                    If Not Records.SystemCode = RecvBuff(DATA_OFFSET) Then
                                         OnFailed(New FailedEventArgs(ErrorCodes.Differ))
                                         Return 0
                                     End If
                                 Else
-                                    Records.SystemCode = RecvBuff(3)
-                                    ModuleCommon.SysCode = RecvBuff(3)
+                                    Records.SystemCode = RecvBuff(DATA_OFFSET)
+                                    ModuleCommon.SysCode = RecvBuff(DATA_OFFSET)
                                 End If
 
                                 ' The handshake passed and SystemFlag is set, so this call sends
@@ -623,7 +619,7 @@ Public Class CollectControl
                             For cnt As Integer = LEN_OFFSET To LEN_OFFSET + LEN_SIZE + CommandLength - 1
                                 sum += RecvBuff(cnt)
                             Next
-                            tmp = BitConverter.GetBytes(CInt(sum)).ElementAt(0)
+                            tmp = BitConverter.GetBytes(sum).ElementAt(0)
                             If Not tmp = RecvBuff(DATA_OFFSET + CommandLength) Then
                                 OnFailed(New FailedEventArgs(ErrorCodes.Checksum))
                                 Return 0
@@ -632,7 +628,7 @@ Public Class CollectControl
                             ' The first data byte is the frame's sequence number. 0 opens the
                             ' transfer, &HFF closes it, and data frames must arrive numbered 1, 2,
                             ' 3 in order.
-                            Select Case RecvBuff(3) 'SeqNo
+                            Select Case RecvBuff(DATA_OFFSET) 'SeqNo
                                 Case COL_GET
                                     If Not SeqNo = 0 Then
                                         OnFailed(New FailedEventArgs(ErrorCodes.Sequence))
@@ -666,14 +662,14 @@ Public Class CollectControl
                                             If _ExecNodesCU.Count > _ExecIndexCU Then _ExecIndexCU += 1 Else _ExecIndex += 1
                                             If _ExecNodesCU.Count > _ExecIndexCU Then
                                                 ' With 4 nodes and 1 done this gives 25.
-                                                ProgressNo = CInt(ProgressTotal / (NodeCount) * (_ExecIndex + _ExecIndexCU))
+                                                ProgressNo = CInt(ProgressTotal / NodeCount * (_ExecIndex + _ExecIndexCU))
                                                 OnProgress(New ProgressEventArgs(ProgressNo, ProgressTotal))
                                                 ' Each node starts again with the REQ_SYS exchange
                                                 ' and fresh sequence counters.
                                                 SystemFlag = False : SeqNo = 0 : SeqTotal = 0
                                                 Return SendCommand()
                                             ElseIf _ExecNodesCH.Count > _ExecIndex Then
-                                                ProgressNo = CInt(ProgressTotal / (NodeCount) * (_ExecIndex + _ExecIndexCU))
+                                                ProgressNo = CInt(ProgressTotal / NodeCount * (_ExecIndex + _ExecIndexCU))
                                                 OnProgress(New ProgressEventArgs(ProgressNo, ProgressTotal))
                                                 SystemFlag = False : SeqNo = 0 : SeqTotal = 0
                                                 Return SendCommand()
@@ -683,7 +679,7 @@ Public Class CollectControl
                                         Return 0
                                     End If
                                 Case Else
-                                    If Not RecvBuff(3) = SeqNo Then
+                                    If Not RecvBuff(DATA_OFFSET) = SeqNo Then
                                         OnFailed(New FailedEventArgs(ErrorCodes.Sequence))
                                         Return 0
                                     End If
@@ -706,7 +702,7 @@ Public Class CollectControl
                             For cnt As Integer = LEN_OFFSET To LEN_OFFSET + LEN_SIZE + CommandLength - 1
                                 sum += RecvBuff(cnt)
                             Next
-                            tmp = BitConverter.GetBytes(CInt(sum)).ElementAt(0)
+                            tmp = BitConverter.GetBytes(sum).ElementAt(0)
                             If Not tmp = RecvBuff(DATA_OFFSET + CommandLength) Then
                                 OnFailed(New FailedEventArgs(ErrorCodes.Checksum))
                                 Return 0
@@ -728,7 +724,7 @@ Public Class CollectControl
                             For cnt As Integer = LEN_OFFSET To LEN_OFFSET + LEN_SIZE + CommandLength - 1
                                 sum += RecvBuff(cnt)
                             Next
-                            tmp = BitConverter.GetBytes(CInt(sum)).ElementAt(0)
+                            tmp = BitConverter.GetBytes(sum).ElementAt(0)
                             If Not tmp = RecvBuff(DATA_OFFSET + CommandLength) Then
                                 OnFailed(New FailedEventArgs(ErrorCodes.Checksum))
                                 Return 0
@@ -750,7 +746,7 @@ Public Class CollectControl
                             For cnt As Integer = LEN_OFFSET To LEN_OFFSET + LEN_SIZE + CommandLength - 1
                                 sum += RecvBuff(cnt)
                             Next
-                            tmp = BitConverter.GetBytes(CInt(sum)).ElementAt(0)
+                            tmp = BitConverter.GetBytes(sum).ElementAt(0)
                             If Not tmp = RecvBuff(DATA_OFFSET + CommandLength) Then
                                 OnFailed(New FailedEventArgs(ErrorCodes.Checksum))
                                 Return 0
@@ -772,7 +768,7 @@ Public Class CollectControl
                             For cnt As Integer = LEN_OFFSET To LEN_OFFSET + LEN_SIZE + CommandLength - 1
                                 sum += RecvBuff(cnt)
                             Next
-                            tmp = BitConverter.GetBytes(CInt(sum)).ElementAt(0)
+                            tmp = BitConverter.GetBytes(sum).ElementAt(0)
                             If Not tmp = RecvBuff(DATA_OFFSET + CommandLength) Then
                                 OnFailed(New FailedEventArgs(ErrorCodes.Checksum))
                                 Return 0
@@ -794,7 +790,7 @@ Public Class CollectControl
                             For cnt As Integer = LEN_OFFSET To LEN_OFFSET + LEN_SIZE + CommandLength - 1
                                 sum += RecvBuff(cnt)
                             Next
-                            tmp = BitConverter.GetBytes(CInt(sum)).ElementAt(0)
+                            tmp = BitConverter.GetBytes(sum).ElementAt(0)
                             If Not tmp = RecvBuff(DATA_OFFSET + CommandLength) Then
                                 OnFailed(New FailedEventArgs(ErrorCodes.Checksum))
                                 Return 0
