@@ -4,14 +4,14 @@ Imports System.Data
 Namespace DrabeBex
 Public Class FailRecord
     Public Shared Function Create(data As Byte(), len As Integer) As FailRecord
-        Dim tid As String = ModuleCommon.AppInfo.NodeKey(data(6))
+        Dim tid As String = ModuleCommon.AppInfo.NodeKey(data(OFFSET_HEADER_NODE))
         ' The concrete type is chosen by name: node key "X" creates DrabeBex.FailRecordX. An
         ' unknown node code gives an empty key, so the name is the base class name. A key with no
         ' matching type makes GetType return Nothing and CreateInstance throw.
         Dim obj As FailRecord = CType(Activator.CreateInstance(Type.[GetType]("DrabeBex.FailRecord" & tid)), FailRecord)
         ' len must not exceed COM_SIZE (256) or data.Length, or Array.Copy throws.
         Array.Copy(data, 0, obj.RawData, 0, len)
-        obj.Node = data(&H6)
+        obj.Node = data(OFFSET_HEADER_NODE)
         ' Callers get Nothing when decoding fails.
         If Not obj.Analize() Then Return Nothing
         Return obj
@@ -91,7 +91,7 @@ Public Class FailRecord
     Public ReadOnly Property RowSize As Integer
         Get
             ' Size depends on the command byte at offset 0; an unknown command gives 0.
-            Select Case RawData(0)
+            Select Case RawData(OFFSET_HEADER_CMD)
                 Case ModuleCommon.DataType.CU
                     Return 235
                 Case ModuleCommon.DataType.CH
@@ -118,7 +118,7 @@ Public Class FailRecord
     ''' </summary>
     Public ReadOnly Property DataSize As Integer
         Get
-            Select Case RawData(0)
+            Select Case RawData(OFFSET_HEADER_CMD)
                 Case ModuleCommon.DataType.CU
                     Return CU_SNAPSHOT_SIZE
                 Case ModuleCommon.DataType.CH

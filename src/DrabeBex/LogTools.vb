@@ -56,8 +56,8 @@ Public Class LogTools
         Dim n As Integer '抽出データの詳細位置
         Dim dr As DataRow
 
-        ' When SysCode is 5 the ConfigType layout is used; any other value uses the 5XG layout.
-        If SysCode = 5 Then
+        ' When SysCode is KE4 the ConfigType layout is used; any other value uses the 5XG layout.
+        If SysCode = ApplicationConfig.System.KE4 Then
             '5XC
             For Each v As ConfigType In System.Enum.GetValues(GetType(ConfigType))
                 dr = CT.NewRow
@@ -113,7 +113,7 @@ Public Class LogTools
                 v = Config(1) And &H3
             Case ConfigType.BackingShift
                 ' Upper nibble of byte 2, 0 to 15. Only 0 to 7 have text, so 8 to 15 show "-".
-                v = CByte(Config(2) >> 4)
+                v = Config(2) >> 4
             Case ConfigType.OngoingShift
                 v = Config(2) And &HF
             Case ConfigType.OngoingThrottleStroke
