@@ -5,7 +5,7 @@ Namespace DrabeBex
 ''' </summary>
 Public Class DialogSetting
     Public Property ConfigTitle As String
-    Public Property MemorytList As List(Of KeyValuePair(Of Integer, String))
+    Public Property MemoryList As List(Of KeyValuePair(Of Integer, String))
     Public Property MemoryVal As Integer
     Public Property SettingList As List(Of KeyValuePair(Of Integer, String))
     Public Property SettingVal As Integer
@@ -14,9 +14,9 @@ Public Class DialogSetting
     ''' Shows the text of the current value, "-" when the list has none, and starts the choice on it.
     ''' </summary>
     Private Sub DialogSetting_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim n As Integer = MemorytList.FindIndex(Function(kvp As KeyValuePair(Of Integer, String)) kvp.Key = MemoryVal)
+        Dim n As Integer = MemoryList.FindIndex(Function(kvp As KeyValuePair(Of Integer, String)) kvp.Key = MemoryVal)
         LabelTitle.Text = ConfigTitle
-        LabelMemory.Text = String.Format(My.Resources.LogMessages.T_Current, If(n <> -1, MemorytList(n).Value, "-"))
+        LabelMemory.Text = String.Format(My.Resources.LogMessages.T_Current, If(n <> -1, MemoryList(n).Value, "-"))
         ComboSetting.Items.AddRange(SettingList.Select(Function(kvp) kvp.Value).ToArray())
         ComboSetting.SelectedIndex = SettingList.FindIndex(Function(kvp As KeyValuePair(Of Integer, String)) kvp.Key = MemoryVal)
     End Sub

@@ -139,13 +139,13 @@ Public Class FormSetting
             If SysCode = AppInfo.System.KE4 Then
                 ' The row index is converted directly to the setting type, so the row order built
                 ' in DevInf_Completed must match the ConfigType order.
-                Dim Kid As LogTools.ConfigType = Row
-                Dim List As List(Of KeyValuePair(Of Integer, String)) = LogTools.ConfigDataList(Kid)
+                Dim Kind As LogTools.ConfigType = Row
+                Dim List As List(Of KeyValuePair(Of Integer, String)) = LogTools.ConfigDataList(Kind)
                 Using Dialog As New DialogSetting
-                    Dialog.ConfigTitle = LogTools.ConfigTitle(Kid)         'Config名の取得
-                    Dialog.MemorytList = List                           '設定可能Configの取得
-                    Dialog.MemoryVal = LogTools.AnalizeConfig(Results.MemoryConfig, Kid)    '現在のConfigの取得
-                    Dialog.SettingList = LogTools.ConfigDataList(Kid)
+                    Dialog.ConfigTitle = LogTools.ConfigTitle(Kind)         'Config名の取得
+                    Dialog.MemoryList = List                           '設定可能Configの取得
+                    Dialog.MemoryVal = LogTools.AnalizeConfig(Results.MemoryConfig, Kind)    '現在のConfigの取得
+                    Dialog.SettingList = LogTools.ConfigDataList(Kind)
                     'ダイヤログ表示
                     If Not DialogResult.OK = Dialog.ShowDialog() Then
                         'キャンセル時終了
@@ -161,19 +161,19 @@ Public Class FormSetting
 
                 ' Only the local copy changes here. The unit receives it through the Setting job
                 ' started below.
-                Results.MemoryConfig = LogTools.SetConfig(Results.MemoryConfig, Kid, Idx)
+                Results.MemoryConfig = LogTools.SetConfig(Results.MemoryConfig, Kind, Idx)
 
             Else
 
                 ' Any system other than KE4 uses the 5XG setting layout and the 5XG row order.
-                Dim KV As LogTools.ConfigType_5XG = Row
-                Dim List As List(Of KeyValuePair(Of Integer, String)) = LogTools.ConfigDataList_5XG(KV)
+                Dim Kind As LogTools.ConfigType_5XG = Row
+                Dim List As List(Of KeyValuePair(Of Integer, String)) = LogTools.ConfigDataList_5XG(Kind)
 
                 Using Dialog As New DialogSetting
-                    Dialog.ConfigTitle = LogTools.ConfigTitle_5XG(KV)         'Config名の取得
-                    Dialog.MemorytList = List                           '設定可能Configの取得
-                    Dialog.MemoryVal = LogTools.AnalizeConfig_5XG(Results.MemoryConfig, KV)    '現在のConfigの取得
-                    Dialog.SettingList = LogTools.ConfigDataList_5XG(KV)
+                    Dialog.ConfigTitle = LogTools.ConfigTitle_5XG(Kind)         'Config名の取得
+                    Dialog.MemoryList = List                           '設定可能Configの取得
+                    Dialog.MemoryVal = LogTools.AnalizeConfig_5XG(Results.MemoryConfig, Kind)    '現在のConfigの取得
+                    Dialog.SettingList = LogTools.ConfigDataList_5XG(Kind)
                     'ダイヤログ表示
                     If Not DialogResult.OK = Dialog.ShowDialog() Then
                         'キャンセル時終了
@@ -186,7 +186,7 @@ Public Class FormSetting
                     '欠損値時終了
                     Exit Sub
                 End If
-                Results.MemoryConfig = LogTools.SetConfig_5XG(Results.MemoryConfig, KV, Idx)
+                Results.MemoryConfig = LogTools.SetConfig_5XG(Results.MemoryConfig, Kind, Idx)
             End If
 
             ' Clears the flags before every job, so the timer and the completion handshake start

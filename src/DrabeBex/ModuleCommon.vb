@@ -34,18 +34,18 @@ Public Module ModuleCommon
     Public Function CreateFolder(Name As String) As Boolean
         Dim FolderNames() As String
         Dim RetVal As Boolean
-        Dim UniName As String = ""
+        Dim FolderPath As String = ""
 
         RetVal = True
         If (System.IO.Directory.Exists(Name) = False) Then
             ' なければ，フォルダを作成する
             FolderNames = Name.Split("\"c)
-            UniName = ""
+            FolderPath = ""
             Try
                 For i = 0 To FolderNames.Length - 1
-                    UniName &= FolderNames(i) & "\"
-                    If (System.IO.Directory.Exists(UniName) = False) Then
-                        System.IO.Directory.CreateDirectory(UniName)
+                    FolderPath &= FolderNames(i) & "\"
+                    If (System.IO.Directory.Exists(FolderPath) = False) Then
+                        System.IO.Directory.CreateDirectory(FolderPath)
                     End If
                 Next
             Catch ex As Exception
